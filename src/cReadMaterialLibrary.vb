@@ -106,13 +106,13 @@ Imports System.Xml.Schema
             ' A folder that does not exist, or is not set, is skipped without error.
             If IO.Directory.Exists(FileFolder) Then
                 Dim StrArray() As String
-                ' A three-letter extension pattern can also match longer extensions that begin
-                ' with xml, so the names are filtered again below.
-                StrArray = IO.Directory.GetFiles(FileFolder, "*.XML")
+                ' A pattern such as "*.XML" is case-sensitive under Mono, so every file is
+                ' listed and the names ending in .xml, in any case, are kept below.
+                StrArray = IO.Directory.GetFiles(FileFolder)
                 Dim FileList As New ArrayList
                 Dim fileName As String
                 For Each fileName In StrArray
-                    If fileName.ToLower.EndsWith("xml") Then
+                    If fileName.ToLower.EndsWith(".xml") Then
                         FileList.Add(fileName)
                     End If
                 Next
