@@ -628,12 +628,11 @@ Imports System.Xml.Schema
                                         IsDefaultMaterial = False
 
                                     ElseIf StrComp("standard", materialLibraryReader.Name.ToLower, CompareMethod.Text) = 0 Then
-                                        ' At the end of a standard, its units fall back to the
-                                        ' collection's and the per-type default flags are
-                                        ' cleared. Without this, a following standard with no
-                                        ' attributes would inherit them.
-                                        StandardUnits = CollectionUnits
-                                        StandardForceUnits = CollectionForceUnits
+                                        ' At the end of a standard, its units and the per-type
+                                        ' default flags are cleared, so a following standard
+                                        ' with no attributes inherits from its own collection.
+                                        StandardUnits = ""
+                                        StandardForceUnits = ""
                                         IsDefaultSteel = False
                                         IsDefaultConcrete = False
                                         IsDefaultOther = False
@@ -643,17 +642,17 @@ Imports System.Xml.Schema
                                         IsDefaultTendon = False
 
                                     ElseIf StrComp("collection", materialLibraryReader.Name.ToLower, CompareMethod.Text) = 0 Then
-                                        ' At the end of a collection, its units fall back to
-                                        ' the region's.
-                                        CollectionUnits = RegionUnits
-                                        CollectionForceUnits = RegionForceUnits
+                                        ' At the end of a collection, its units are cleared so
+                                        ' the next collection inherits from its own region.
+                                        CollectionUnits = ""
+                                        CollectionForceUnits = ""
 
                                     ElseIf StrComp("region", materialLibraryReader.Name.ToLower, CompareMethod.Text) = 0 Then
-                                        ' At the end of a region, its units fall back to the
-                                        ' control units and the region default flag is
-                                        ' cleared.
-                                        RegionUnits = ControlUnits
-                                        RegionForceUnits = ControlForceUnits
+                                        ' At the end of a region, its units and the region
+                                        ' default flag are cleared, so the next region inherits
+                                        ' the control units.
+                                        RegionUnits = ""
+                                        RegionForceUnits = ""
                                         IsDefaultRegion = False
 
                                     End If
