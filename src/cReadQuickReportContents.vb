@@ -773,6 +773,7 @@ Public Class cReadQuickReportContents
             ReDim FormatFileName(0)
             ReDim LogoFileName(0)
             ReDim CompanyName(0)
+            ReDim ReportTitle(0)
 
             NumberReportSections = 0
             NumberReportPictures = 0
