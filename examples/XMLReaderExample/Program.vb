@@ -79,7 +79,7 @@ Module Program
             Console.WriteLine("item " & i & ": " & Kind & " " & n & ": " & Values)
         Next
         Report.ClearMemory()
-        Console.WriteLine("after ClearMemory: " & Report.NumberReportItems & " items, title " & (Report.ReportTitle.Length = 1 AndAlso Report.ReportTitle(0) Is Nothing))
+        Console.WriteLine("after ClearMemory: " & Report.NumberReportItems & " items, title """ & Join(Report.ReportTitle, "") & """")
     End Sub
 
     Sub ShowMaterials(ByVal ApplicationFolder As String, ByVal UserFolder As String)
