@@ -178,7 +178,8 @@ Imports System.Xml.Schema
                         ' Using closes the file even when parsing throws part way through.
                         Using materialLibraryReader As Xml.XmlReader = Xml.XmlReader.Create(Me._FileName, spreadSettings)
 
-                            While materialLibraryReader.Read
+                            Dim Handled As String = ""
+                            While ReadNextNode(materialLibraryReader, Handled)
 
                                 'Pass XMLReader on to the next node until it comes to a node that is an Element (not whitespace etc.)
                                 materialLibraryReader.MoveToContent()

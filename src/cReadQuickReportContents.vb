@@ -47,6 +47,7 @@ Public Class cReadQuickReportContents
             Dim rsIsPageBreak, rsIsBlankLine, rsIsOther As Boolean
             Dim EnumValue As Long
             Dim StringValue As String
+            Dim Handled As String = ""
 
             ' True is returned unless the file is missing, schema validation reported errors, or
             ' reading threw an exception.
@@ -104,7 +105,7 @@ Public Class cReadQuickReportContents
 
             Using reader As System.Xml.XmlReader = System.Xml.XmlReader.Create(FName, settings)
 
-                While reader.Read
+                While ReadNextNode(reader, Handled)
 
                     ' MoveToContent skips whitespace, comments and processing instructions, so the
                     ' checks below see an element, text or end tag.

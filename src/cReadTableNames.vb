@@ -61,6 +61,7 @@ Public Class cReadTableNames
 		Dim readerSettings As XmlReaderSettings
 		Dim Reader As System.Xml.XmlReader
 		Dim exc As Exception
+		Dim Handled As String = ""
 
 		Try
 			ReadFile = True
@@ -100,7 +101,7 @@ Public Class cReadTableNames
 			Try
 				' Validation errors do not stop the loop, so DBTable is still filled even when
 				' ReadFile ends False.
-				Do While (Reader.Read())
+				Do While (ReadNextNode(Reader, Handled))
 					'MoveToContent skips by any elements that are not content nodes
 					Reader.MoveToContent()
 

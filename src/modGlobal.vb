@@ -70,4 +70,25 @@ Module modGlobal
         Next i
 
     End Function
+
+    ''' <summary>
+    ''' Moves Reader on to the next content node for the readers' loops. ReadElementContentAs
+    ''' leaves the reader on the node after the element it read, which has not been handled yet,
+    ''' so that node is not read past. Handled keeps the line and position of the node handled
+    ''' last. Returns False at the end of the file.
+    ''' </summary>
+    Public Function ReadNextNode(ByVal Reader As Xml.XmlReader, ByRef Handled As String) As Boolean
+
+        Dim LineInfo As Xml.IXmlLineInfo = CType(Reader, Xml.IXmlLineInfo)
+
+        'Back from an attribute to its element, which has been handled
+        Reader.MoveToElement()
+        If Reader.ReadState <> Xml.ReadState.Interactive OrElse Handled = LineInfo.LineNumber & ":" & LineInfo.LinePosition Then
+            If Not Reader.Read() Then Return False
+        End If
+        Reader.MoveToContent()
+        Handled = LineInfo.LineNumber & ":" & LineInfo.LinePosition
+        ReadNextNode = Not Reader.EOF
+
+    End Function
 End Module

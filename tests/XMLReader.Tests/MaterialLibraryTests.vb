@@ -24,8 +24,11 @@ Public Class MaterialLibraryTests
         Return String.Join(" ", Materials.QuickMaterial.Select(Function(q) q.Grade(0)))
     End Function
 
-    <Fact>
-    Public Sub MergesApplicationThenUserLibraries()
+    ' Without formatting, each element follows the one before it with no whitespace between.
+    <Theory>
+    <InlineData(SaveOptions.None)>
+    <InlineData(SaveOptions.DisableFormatting)>
+    Public Sub MergesApplicationThenUserLibraries(ByVal Options As SaveOptions)
         Dim Application As String = NewFolder(), User As String = NewFolder()
         Save(Application, "app.xml",
             <propertyFile>
@@ -43,7 +46,7 @@ Public Class MaterialLibraryTests
                         </standard>
                     </collection>
                 </region>
-            </propertyFile>)
+            </propertyFile>, Options)
         Save(User, "user.xml",
             <propertyFile>
                 <control lengthUnits="in" forceUnits="kip"/>
@@ -54,7 +57,7 @@ Public Class MaterialLibraryTests
                         </standard>
                     </collection>
                 </region>
-            </propertyFile>)
+            </propertyFile>, Options)
         Dim Materials As New M.S_QuickMaterialArray
         Using Shown As New Boxes
             Assert.True(Read(Application, User, Materials))

@@ -2,9 +2,9 @@ Imports Xunit
 
 Public Class ReportContentsTests
 
-    Private Shared Function Read(ByVal Xml As XElement, ByRef Report As cReadQuickReportContents.SNet_ReportItemData) As Boolean
+    Private Shared Function Read(ByVal Xml As XElement, ByRef Report As cReadQuickReportContents.SNet_ReportItemData, Optional ByVal Options As SaveOptions = SaveOptions.None) As Boolean
         Dim Reader As New cReadQuickReportContents
-        Reader.FileName = Save(NewFolder(), "r.xml", Xml)
+        Reader.FileName = Save(NewFolder(), "r.xml", Xml, Options)
         Reader.ProgramName = "Report test"
         Return Reader.ReadFile(Report)
     End Function
@@ -17,8 +17,11 @@ Public Class ReportContentsTests
         Return Text.Trim
     End Function
 
-    <Fact>
-    Public Sub ReadsControlValuesThenItemsInFileOrder()
+    ' Without formatting, each element follows the one before it with no whitespace between.
+    <Theory>
+    <InlineData(SaveOptions.None)>
+    <InlineData(SaveOptions.DisableFormatting)>
+    Public Sub ReadsControlValuesThenItemsInFileOrder(ByVal Options As SaveOptions)
         Dim Report As New cReadQuickReportContents.SNet_ReportItemData
         Using Shown As New Boxes
             Assert.True(Read(
@@ -38,7 +41,7 @@ Public Class ReportContentsTests
                     <item><page_break><number>1</number></page_break></item>
                     <item><blank_line><number>2</number></blank_line></item>
                     <item><more><type>4</type></more></item>
-                </report>, Report))
+                </report>, Report, Options))
             Assert.Empty(Shown.Captions)
         End Using
         Assert.Equal({"2.1", "main.fmt", "logo.png", "Acme", "Summary"},

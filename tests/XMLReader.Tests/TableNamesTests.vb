@@ -37,12 +37,15 @@ Public Class TableNamesTests
             </table>
         </tables>
 
-    <Fact>
-    Public Sub ReadsEachTableWithItsOwnFields()
+    ' Without formatting, each element follows the one before it with no whitespace between.
+    <Theory>
+    <InlineData(SaveOptions.None)>
+    <InlineData(SaveOptions.DisableFormatting)>
+    Public Sub ReadsEachTableWithItsOwnFields(ByVal Options As SaveOptions)
         Dim Tables() As cReadTableNames.S_DBTableList = Nothing
         Dim Count As Integer = 0
         Using Shown As New Boxes
-            Assert.True(Read(Save(NewFolder(), "t.xml", TwoTables), Tables, Count))
+            Assert.True(Read(Save(NewFolder(), "t.xml", TwoTables, Options), Tables, Count))
             Assert.Empty(Shown.Captions)
         End Using
         Assert.Equal("T1=Joints[J=Joint;X=Global X;]T2=Frames[F=Frame;]", Describe(Tables, Count))

@@ -1,6 +1,6 @@
 ''' <summary>
-''' Writes each test's XML into a folder of its own. XElement.Save puts one element on a line,
-''' as the readers need.
+''' Writes each test's XML into a folder of its own, one element on a line unless Options says
+''' otherwise.
 ''' </summary>
 Module TestFiles
 
@@ -10,9 +10,9 @@ Module TestFiles
         Return Folder
     End Function
 
-    Function Save(ByVal Folder As String, ByVal Name As String, ByVal Xml As XElement) As String
+    Function Save(ByVal Folder As String, ByVal Name As String, ByVal Xml As XElement, Optional ByVal Options As SaveOptions = SaveOptions.None) As String
         Dim FileName As String = IO.Path.Combine(Folder, Name)
-        Xml.Save(FileName)
+        Xml.Save(FileName, Options)
         Return FileName
     End Function
 
