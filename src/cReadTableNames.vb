@@ -55,12 +55,10 @@ Public Class cReadTableNames
 									ByRef NumberDBTables As Integer) As Boolean
 
 		Dim SchemaPath As String
-		Dim validationErrorsOccurred, SchemaError, XMLError As Boolean
 
 		Dim settings As New XmlSchemaSet()
 		Dim readerSettings As XmlReaderSettings
 		Dim Reader As System.Xml.XmlReader
-		Dim exc As Exception
 		Dim Handled As String = ""
 
 		Try
@@ -73,9 +71,6 @@ Public Class cReadTableNames
 				GoTo Err_Exit
 			End If
 
-			validationErrorsOccurred = False
-			SchemaError = False
-			XMLError = False
 			NumberErrors = 0
 			ReDim ErrorMsg(NumberErrors)
 
@@ -124,16 +119,16 @@ Public Class cReadTableNames
 							ReDim Preserve DBTable(NumberDBTables).fname(DBTable(NumberDBTables).nfields)
 
 						ElseIf StrComp("tkey", Reader.Name, vbTextCompare) = 0 Then
-							DBTable(NumberDBTables).tkey(1) = CStr(Reader.ReadElementContentAsString)
+							DBTable(NumberDBTables).tkey(1) = Reader.ReadElementContentAsString
 
 						ElseIf StrComp("tname", Reader.Name, vbTextCompare) = 0 Then
-							DBTable(NumberDBTables).tname(1) = CStr(Reader.ReadElementContentAsString)
+							DBTable(NumberDBTables).tname(1) = Reader.ReadElementContentAsString
 
 						ElseIf StrComp("fkey", Reader.Name, vbTextCompare) = 0 Then
-							DBTable(NumberDBTables).fkey(DBTable(NumberDBTables).nfields) = CStr(Reader.ReadElementContentAsString)
+							DBTable(NumberDBTables).fkey(DBTable(NumberDBTables).nfields) = Reader.ReadElementContentAsString
 
 						ElseIf StrComp("fname", Reader.Name, vbTextCompare) = 0 Then
-							DBTable(NumberDBTables).fname(DBTable(NumberDBTables).nfields) = CStr(Reader.ReadElementContentAsString)
+							DBTable(NumberDBTables).fname(DBTable(NumberDBTables).nfields) = Reader.ReadElementContentAsString
 
 						Else
 							'Error
@@ -156,7 +151,6 @@ Public Class cReadTableNames
 			End If
 
 		Catch ex As Exception
-			exc = ex
 			'Make generic error message
 			ReadFile = False
 			Call ReportXMLError(FName, ProgramName)
