@@ -85,20 +85,20 @@ Imports System.Xml.Schema
         Dim NewFileAdded As Boolean
 
         ' XSD Validation
-        Dim StrSchema As XmlSchemaSet = New XmlSchemaSet()
+        Dim SchemaSet As XmlSchemaSet = New XmlSchemaSet()
 
         NewFileAdded = False
 
         'Read the materials library
-        Dim CollectionCheck As Integer = 0
+        Dim FolderPass As Integer = 0
         Dim ControlUnits, ControlForceUnits, RegionName, RegionUnits, RegionForceUnits, CollectionUnits, CollectionForceUnits, StandardName, StandardUnits, StandardForceUnits, MaterialUnits, MaterialForceUnits As String
         Dim SU As String
         Dim IsDefaultRegion, IsDefaultSteel, IsDefaultConcrete, IsDefaultOther, IsDefaultAluminum, IsDefaultColdFormed, IsDefaultRebar, IsDefaultTendon As Boolean
         Dim IsDefaultMaterial As Boolean = False
         ' Pass 0 reads the application folder and pass 1 reads the user folder.
-        For CollectionCheck = 0 To 1
+        For FolderPass = 0 To 1
             Dim FileFolder As String
-            If CollectionCheck = 0 Then
+            If FolderPass = 0 Then
                 FileFolder = Me.ApplicationFilePath
             Else
                 FileFolder = Me.UserFilePath
@@ -165,18 +165,18 @@ Imports System.Xml.Schema
 
                         ' The schema is always taken from the application folder, even when
                         ' reading user files. If the .xsd file is absent, the set stays empty.
-                        StrSchema = New XmlSchemaSet()
-                        If IO.File.Exists(IO.Path.Combine(Me._ApplicationFilePath, "ZenleLixMaterialLibrary.xsd")) = True Then StrSchema.Add("http://www.materiallibrary.example", IO.Path.Combine(Me._ApplicationFilePath, "ZenleLixMaterialLibrary.xsd"))
+                        SchemaSet = New XmlSchemaSet()
+                        If IO.File.Exists(IO.Path.Combine(Me._ApplicationFilePath, "ZenleLixMaterialLibrary.xsd")) = True Then SchemaSet.Add("http://www.materiallibrary.example", IO.Path.Combine(Me._ApplicationFilePath, "ZenleLixMaterialLibrary.xsd"))
 
-                        Dim spreadSettings As New XmlReaderSettings()
-                        spreadSettings.ValidationType = ValidationType.Schema
-                        spreadSettings.Schemas = StrSchema
+                        Dim readerSettings As New XmlReaderSettings()
+                        readerSettings.ValidationType = ValidationType.Schema
+                        readerSettings.Schemas = SchemaSet
                         ' The throwing handler ends the file at its first validation error;
                         ' the Catch in the file loop absorbs the exception.
-                        AddHandler spreadSettings.ValidationEventHandler, AddressOf ValidationCallBackThrows
+                        AddHandler readerSettings.ValidationEventHandler, AddressOf ValidationCallBackThrows
 
                         ' Using closes the file even when parsing throws part way through.
-                        Using materialLibraryReader As Xml.XmlReader = Xml.XmlReader.Create(Me._FileName, spreadSettings)
+                        Using materialLibraryReader As Xml.XmlReader = Xml.XmlReader.Create(Me._FileName, readerSettings)
 
                             Dim Handled As String = ""
                             While ReadNextNode(materialLibraryReader, Handled)
@@ -662,7 +662,7 @@ Imports System.Xml.Schema
 
                             End While 'materialLibraryReader.Read
 
-                        End Using 'Xml.XmlReader.Create(Me._FileName, spreadSettings)
+                        End Using 'Xml.XmlReader.Create(Me._FileName, readerSettings)
 
                     Catch E As Exception
 

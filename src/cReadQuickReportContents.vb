@@ -36,11 +36,11 @@ Public Class cReadQuickReportContents
     ''' index into that kind's array, so the items keep the file's order across all kinds.
     ''' </summary>
     Public Function ReadFile(ByRef ReportItemData As SNet_ReportItemData) As Boolean
-        Dim sch As System.Xml.Schema.XmlSchemaSet = New System.Xml.Schema.XmlSchemaSet
+        Dim SchemaSet As System.Xml.Schema.XmlSchemaSet = New System.Xml.Schema.XmlSchemaSet
 
         Try
 
-            Dim FileString As String
+            Dim SchemaPath As String
             Dim rsIsControl, rsIsItem As Boolean
             Dim rsIsSection, rsIsPicture, rsIsTable, rsIsTableHeaders, rsIsRowHeaders As Boolean
             Dim rsIsText As Boolean
@@ -81,19 +81,19 @@ Public Class cReadQuickReportContents
             ' both the count and the last valid index.
             ReDim ErrorMsg(NumberErrors)
 
-            sch = New System.Xml.Schema.XmlSchemaSet
+            SchemaSet = New System.Xml.Schema.XmlSchemaSet
 
-            FileString = GetFilePath(Application.ExecutablePath)
+            SchemaPath = GetFilePath(Application.ExecutablePath)
             ' The schema is loaded only when the .xsd file sits in the executable's folder.
-            If System.IO.File.Exists(FileString & "ZenleLixDefaultReportContents.xsd") Then
+            If System.IO.File.Exists(SchemaPath & "ZenleLixDefaultReportContents.xsd") Then
                 ' The schema is registered under this target namespace, so it applies only to
                 ' elements in that namespace.
-                sch.Add("http://www.lanmevik.com", FileString & "ZenleLixDefaultReportContents.xsd")
+                SchemaSet.Add("http://www.lanmevik.com", SchemaPath & "ZenleLixDefaultReportContents.xsd")
             End If
 
             Dim settings As XmlReaderSettings = New XmlReaderSettings()
             settings.ValidationType = ValidationType.Schema
-            settings.Schemas = sch
+            settings.Schemas = SchemaSet
             ' Validation problems are routed to ValidationCallBack, which only counts and records
             ' them. Reading goes on, and the errors are reported together after the loop.
             AddHandler settings.ValidationEventHandler, AddressOf ValidationCallBack

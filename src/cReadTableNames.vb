@@ -56,7 +56,7 @@ Public Class cReadTableNames
 
 		Dim SchemaPath As String
 
-		Dim settings As New XmlSchemaSet()
+		Dim SchemaSet As New XmlSchemaSet()
 		Dim readerSettings As XmlReaderSettings
 		Dim Reader As System.Xml.XmlReader
 		Dim Handled As String = ""
@@ -75,7 +75,7 @@ Public Class cReadTableNames
 			ReDim ErrorMsg(NumberErrors)
 
 			'Set settings for XML reader
-			settings = New XmlSchemaSet()
+			SchemaSet = New XmlSchemaSet()
 
 			'Find path to schema file
 			SchemaPath = GetFilePath(System.Windows.Forms.Application.ExecutablePath)
@@ -83,12 +83,12 @@ Public Class cReadTableNames
 			' The schema is added only when it is found beside the program; the file is read
 			' either way.
 			If System.IO.File.Exists(SchemaPath & "ZenleLixDefaultTableNameFile.xsd") Then
-				settings.Add("http://www.vendor.example", SchemaPath & "ZenleLixDefaultTableNameFile.xsd")
+				SchemaSet.Add("http://www.vendor.example", SchemaPath & "ZenleLixDefaultTableNameFile.xsd")
 			End If
 
 			readerSettings = New XmlReaderSettings()
 			readerSettings.ValidationType = ValidationType.Schema
-			readerSettings.Schemas = settings
+			readerSettings.Schemas = SchemaSet
 			AddHandler readerSettings.ValidationEventHandler, AddressOf ValidationCallBack
 
 			Reader = System.Xml.XmlReader.Create(FName, readerSettings)
